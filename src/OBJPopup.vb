@@ -56,6 +56,15 @@ Public Class OBJPopup
 
   Private m_ResMan As Resources.ResourceManager
 
+  Public Sub New()
+    m_ResMan = New Resources.ResourceManager("LMPopup.strings", Me.GetType.Assembly)
+    m_ListjQueryEffects = New jQueryEffectList
+    ' No content to create until the host asks for it.
+    m_src = "NULL"
+    ' The caption band holds the 16px close icon at 13 and the 14-point title from 14 down.
+    m_CaptionHeight = 40
+  End Sub
+
   Private Sub AddActions()
     ' Only these three actions are kept, each in a fixed slot. A slot stays Nothing if its action
     ' is missing, and if an action appears twice the later entry wins.
@@ -950,6 +959,8 @@ Public Class OBJPopup
   End Sub
 
   Public Overrides Sub GetDefaultWH(ByRef w As Integer, ByRef h As Integer)
+    ' The host asks for the size before Init, with the wrapper already handed over.
+    m_objectwrp.GetKernel(m_kernel)
     If m_kernel.isjQueryMobileVersion = False Then
       ' These defaults match the min_height that Init sets: 480 on the desktop and 100 on mobile.
       w = 480
