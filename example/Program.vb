@@ -64,13 +64,7 @@ Module Program
 
   Private Function NewPopup(ByVal wrp As CLMObject) As OBJPopup
     Dim popup As New OBJPopup()
-    wrp.manageobject = popup
-    popup.m_Privateobjectwrp = wrp
-    Dim w, h As Integer
-    popup.GetDefaultWH(w, h)
-    wrp.w = w
-    wrp.h = h
-    popup.Init(wrp)
+    Call New KernManage.CKernelManage().PlaceManageObject(wrp, popup)
     Return popup
   End Function
 

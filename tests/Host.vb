@@ -11,13 +11,7 @@ Module Host
     Dim wrp As CLMObject = Nothing
     kernel.GetObjectFromName(kernel.AddObjectNoDlgDim0("LMPopup"), wrp)
     Dim popup As New OBJPopup()
-    wrp.manageobject = popup
-    popup.m_Privateobjectwrp = wrp
-    Dim w, h As Integer
-    popup.GetDefaultWH(w, h)
-    wrp.w = w
-    wrp.h = h
-    popup.Init(wrp)
+    Call New KernManage.CKernelManage().PlaceManageObject(wrp, popup)
     Return popup
   End Function
 
