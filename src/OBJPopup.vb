@@ -131,7 +131,7 @@ Public Class OBJPopup
 
       'Centered in the parent
       m_objectwrp.margin_left = 0
-      m_objectwrp.margin_left = 0
+      m_objectwrp.margin_right = 0
 
       m_objectwrp.IsFullWidth = LMHypKernelWrp10.LMBoolValue.LMBV_TRUE
       m_objectwrp.NeedContentAlignmentToolbar = LMHypKernelWrp10.LMBoolValue.LMBV_TRUE
@@ -207,14 +207,14 @@ Public Class OBJPopup
         objObj.x = 2
         ' The child is inset 2px on each side and placed below the caption when one is shown. For
         ' example, h=480 with a caption height of 30 gives y=32 and h=446; without a caption it
-        ' gives y=2 and h=474.
+        ' gives y=2 and h=476.
         objObj.w = m_objectwrp.w - 4
         If m_caption Then
           objObj.y = m_CaptionHeight + 2
           objObj.h = m_objectwrp.h - m_CaptionHeight - 4
         Else
           objObj.y = 2
-          objObj.h = m_objectwrp.h - 6
+          objObj.h = m_objectwrp.h - 4
         End If
 
         m_kernel.ReflectSizeChange(strLMObj)
@@ -388,8 +388,11 @@ Public Class OBJPopup
     gfxPath.AddArc(Bounds.X, Bounds.Y + Bounds.Height - CornerRadius, CornerRadius, CornerRadius, 90, 90)
     gfxPath.CloseAllFigures()
 
-    gfx.FillPath(New SolidBrush(FillColor), gfxPath)
+    Dim fillBrush As New SolidBrush(FillColor)
+    gfx.FillPath(fillBrush, gfxPath)
     gfx.DrawPath(DrawPen, gfxPath)
+    fillBrush.Dispose()
+    gfxPath.Dispose()
 
   End Sub
 
@@ -439,7 +442,7 @@ Public Class OBJPopup
       graf.FillRectangle(backBrush, xi, yi, wi + 1, hi + 1)
     End If
 
-    graf.DrawRectangle(New Pen(System.Drawing.Color.FromArgb(255, 160, 160, 160)), 0, 0, wi - 1, hi - 1)
+    graf.DrawRectangle(New Pen(System.Drawing.Color.FromArgb(255, 160, 160, 160)), xi, yi, wi - 1, hi - 1)
 
 
     If m_caption = True Then
@@ -479,6 +482,8 @@ Public Class OBJPopup
     Dim grafbmp As Graphics = Graphics.FromImage(bmp)
     Me.Draw(grafbmp, 0, 0, m_objectwrp.w, m_objectwrp.h)
     graf.DrawImage(bmp, 0, 0, wi, hi)
+    grafbmp.Dispose()
+    bmp.Dispose()
   End Sub
 
   Public Function GetBackgroundColor() As String
@@ -868,7 +873,9 @@ Public Class OBJPopup
     ' m_modalopacity is a percentage. CStr follows the current culture, so a decimal comma is
     ' replaced with a dot. For example, 50 becomes "0.5".
     fiojs.WriteString("   $("".ui-widget-overlay"").css({'opacity':'" & CStr(m_modalopacity / 100).Replace(",", ".") & "','background':'none','background-Color':'#000000'})")
-    fiojs.WriteString("   $('.ui-widget-overlay').click(function() { $(""#" & ObjectName & """).dialog('close'); });")
+    If m_closeclickoutside Then
+      fiojs.WriteString("   $('.ui-widget-overlay').unbind('click').click(function() { $(""#" & ObjectName & """).dialog('close'); });")
+    End If
 
     fiojs.WriteString("}")
 

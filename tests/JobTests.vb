@@ -154,6 +154,7 @@ Public Class JobTests
     Assert.Contains("LMPopup1.ToggleVisibleState=ToggleOpenLMPopup1;", js)
     Assert.Contains("$(""#LMPopup1"").dialog({width:'auto', height:'auto', modal:true, draggable:false, resizable:false, position:[0,0], closeOnEscape:false, closeText:'', title:'It\'s \\ here'});", js)
     Assert.Contains("'opacity':'0.5'", js)
+    Assert.DoesNotContain("click(", js)
     Assert.EndsWith("OpenLMPopup1();" & vbCrLf & vbCrLf, js)
   End Sub
 

@@ -170,6 +170,7 @@ Public Class RuleTests
     Assert.DoesNotContain("minWidth", js)
     Assert.Contains("position:'center', closeOnEscape:false, maxWidth:900, maxHeight:700, closeText:'', title:'', open: function() { $("".ui-widget-overlay"").bind('click',function(){ CloseLMPopup1(); }); }});", js)
     Assert.DoesNotContain("ui-dialog-title-LMPopup1", js)
+    Assert.Contains("$('.ui-widget-overlay').unbind('click').click(", js)
     Assert.EndsWith("else OpenLMPopup1(); }" & vbCrLf & vbCrLf, js)
   End Sub
 
