@@ -399,28 +399,27 @@ Public Class OBJPopup
   Public Overrides Sub Draw(ByVal graf As System.Drawing.Graphics, ByVal xi As Integer, ByVal yi As Integer, ByVal wi As Integer, ByVal hi As Integer)
     'update pos x,y ,w,h
 
-    Dim h, s As Double
-    Dim bh, bb, bs, brgba, b2, g As Integer
+    Dim alpha As Double
+    Dim red, green, blue, brgba, alpha1, alpha2 As Integer
     Dim col1, col2 As Color
 
-    m_kernel.FindColorInPalette(m_BackgroundColor1, h, bs, bh, bb, brgba)
-    b2 = h * 255
+    m_kernel.FindColorInPalette(m_BackgroundColor1, alpha, red, green, blue, brgba)
+    alpha1 = alpha * 255
 
-    ' Color.FromArgb takes (alpha, red, green, blue), so bs, bh and bb carry red, green and blue
-    ' in that order whatever their names say. h is an alpha fraction scaled to 0-255.
-    col1 = Color.FromArgb(b2, bs, bh, bb)
+    ' The palette gives alpha as a fraction; Color.FromArgb takes it scaled to 0-255.
+    col1 = Color.FromArgb(alpha1, red, green, blue)
 
 
-    m_kernel.FindColorInPalette(m_BackgroundColor2, h, bs, bh, bb, brgba)
-    g = h * 255
-    col2 = Color.FromArgb(g, bs, bh, bb)
+    m_kernel.FindColorInPalette(m_BackgroundColor2, alpha, red, green, blue, brgba)
+    alpha2 = alpha * 255
+    col2 = Color.FromArgb(alpha2, red, green, blue)
 
     Dim backPen As Pen
     Dim backBrush As Brush
 
     ' When the fill would be fully transparent, dashed black and white frames are drawn instead,
     ' so the popup stays visible in the editor. For a solid fill, only colour 1 counts.
-    If (m_GradientStyle = 0 And b2 = 0) Or (Not m_GradientStyle = 0 And b2 = 0 And g = 0) Then
+    If (m_GradientStyle = 0 And alpha1 = 0) Or (Not m_GradientStyle = 0 And alpha1 = 0 And alpha2 = 0) Then
       backPen = New Pen(color.Black, 1)
       backPen.DashStyle = Drawing2D.DashStyle.Dash
       graf.DrawRectangle(backPen, xi, yi, wi - 1, hi - 1)
