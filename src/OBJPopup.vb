@@ -486,7 +486,7 @@ Public Class OBJPopup
   End Sub
 
   Public Function GetBackgroundColor() As String
-    Dim hr1, sr1, br1, h2, s2, b2, brgba1, brgba2 As Integer
+    Dim red1, green1, blue1, red2, green2, blue2, brgba1, brgba2 As Integer
     Dim gradientStyleBackground, BackgroundColorDiv1, BackgroundColorDiv2 As String
     Dim color1, color2 As Color
     Dim htmlColor1, htmlColor2 As String
@@ -494,29 +494,27 @@ Public Class OBJPopup
 
     Dim alpha1, alpha2 As Double
 
-    Dim filterW3C As Integer
+    Dim filterGradientType As Integer
 
-    m_kernel.FindColorInPalette(m_BackgroundColor1, alpha1, s2, h2, b2, brgba1)
+    m_kernel.FindColorInPalette(m_BackgroundColor1, alpha1, red1, green1, blue1, brgba1)
 
-    m_kernel.FindColorInPalette(m_BackgroundColor2, alpha2, sr1, hr1, br1, brgba2)
+    m_kernel.FindColorInPalette(m_BackgroundColor2, alpha2, red2, green2, blue2, brgba2)
 
     ' N3 with the invariant culture always writes a dot decimal separator, so 0.5 becomes "0.500"
     ' on any system locale.
-    BackgroundColorDiv1 = "rgba(" & s2 & ", " & h2 & ", " & b2 & ", " & alpha1.ToString("N3", CultureInfo.InvariantCulture) & ")"
-    BackgroundColorDiv2 = "rgba(" & sr1 & ", " & hr1 & ", " & br1 & ", " & alpha2.ToString("N3", CultureInfo.InvariantCulture) & ")"
+    BackgroundColorDiv1 = "rgba(" & red1 & ", " & green1 & ", " & blue1 & ", " & alpha1.ToString("N3", CultureInfo.InvariantCulture) & ")"
+    BackgroundColorDiv2 = "rgba(" & red2 & ", " & green2 & ", " & blue2 & ", " & alpha2.ToString("N3", CultureInfo.InvariantCulture) & ")"
 
-    ' The arguments are again (alpha, red, green, blue), so s2, h2, b2 and sr1, hr1, br1 are the
-    ' RGB channels. An alpha of 0.5 gives Convert.ToInt32(127.5) = 128, because ties round to
-    ' even.
-    color1 = Color.FromArgb(System.Convert.ToInt32(alpha1 * 255), s2, h2, b2)
-    color2 = Color.FromArgb(System.Convert.ToInt32(alpha2 * 255), sr1, hr1, br1)
+    ' An alpha of 0.5 gives Convert.ToInt32(127.5) = 128, because ties round to even.
+    color1 = Color.FromArgb(System.Convert.ToInt32(alpha1 * 255), red1, green1, blue1)
+    color2 = Color.FromArgb(System.Convert.ToInt32(alpha2 * 255), red2, green2, blue2)
 
     ' The filter colour is #AARRGGBB with alpha first. Half-transparent red comes out as
     ' "#80FF0000".
     htmlColor1 = String.Format("#{0:X2}{1:X2}{2:X2}{3:X2}", color1.A, color1.R, color1.G, color1.B)
     htmlColor2 = String.Format("#{0:X2}{1:X2}{2:X2}{3:X2}", color2.A, color2.R, color2.G, color2.B)
 
-    filterW3C = 1
+    filterGradientType = 1
     gradientStyleBackground = ""
     Select Case m_GradientStyle
 
@@ -537,7 +535,7 @@ Public Class OBJPopup
                                   "background-image: linear-gradient(to right, " & BackgroundColorDiv1 & " 0%, " & BackgroundColorDiv2 & " 100%);"
 
       Case 2
-        filterW3C = 0
+        filterGradientType = 0
         gradientStyleBackground = "background-image: -ms-linear-gradient(top, " & BackgroundColorDiv1 & " 0%, " & BackgroundColorDiv2 & " 100%);" & _
                                 "background-image: -moz-linear-gradient(top, " & BackgroundColorDiv1 & " 0%, " & BackgroundColorDiv2 & " 100%);" & _
                                 "background-image: -o-linear-gradient(top, " & BackgroundColorDiv1 & " 0%, " & BackgroundColorDiv2 & " 100%);" & _
@@ -568,7 +566,7 @@ Public Class OBJPopup
     ' diagonal styles fall back to horizontal here. Style 5 matches no Case above, so for it only
     ' this filter line is emitted.
     ie9GradientStyle = gradientStyleBackground & _
-                              "filter:progid:DXImageTransform.Microsoft.gradient(startColorstr=" & htmlColor1 & ",endColorstr=" & htmlColor2 & ", gradientType=" & filterW3C & ");"
+                              "filter:progid:DXImageTransform.Microsoft.gradient(startColorstr=" & htmlColor1 & ",endColorstr=" & htmlColor2 & ", gradientType=" & filterGradientType & ");"
 
     Dim unicolor As String
     unicolor = ""
