@@ -787,7 +787,7 @@ Public Class OBJPopup
   End Function
 
   Public Overrides Function ExportDHTMLOtherScriptNext(ByVal fio As KernFileIO.KernFileIO, ByVal zindex As Integer, ByVal fiojs As KernFileIO.KernFileIO) As Boolean
-    Dim StrOpenBik As String
+    Dim strDialogCall As String
     fiojs.WriteString("var " & ObjectName & "=FindTagFromId(""" & ObjectName & """);")
 
     ' These JS names must match the action strings kept by AddActions ("Show();", "Hide();",
@@ -806,56 +806,56 @@ Public Class OBJPopup
     ' Every option up to the title ends with ", ". The title is last and has no comma, and the
     ' optional open callback starts with its own ", ", so the object literal never ends in a
     ' dangling comma.
-    StrOpenBik = "   $(""#" & ObjectName & """).dialog({"
-    StrOpenBik = StrOpenBik & "width:'auto', height:'auto', "
+    strDialogCall = "   $(""#" & ObjectName & """).dialog({"
+    strDialogCall = strDialogCall & "width:'auto', height:'auto', "
 
 
     ' .NET writes Booleans as "True" or "False". Lowercasing yields valid JavaScript literals.
-    StrOpenBik = StrOpenBik & "modal:" & m_modal.ToString.ToLower & ", "
-    StrOpenBik = StrOpenBik & "draggable:" & m_moveable.ToString.ToLower & ", "
-    StrOpenBik = StrOpenBik & "resizable:" & m_sizeable.ToString.ToLower & ", "
+    strDialogCall = strDialogCall & "modal:" & m_modal.ToString.ToLower & ", "
+    strDialogCall = strDialogCall & "draggable:" & m_moveable.ToString.ToLower & ", "
+    strDialogCall = strDialogCall & "resizable:" & m_sizeable.ToString.ToLower & ", "
 
     If m_center Then
-      StrOpenBik = StrOpenBik & "position:'center', "
+      strDialogCall = strDialogCall & "position:'center', "
     Else
-      StrOpenBik = StrOpenBik & "position:[" & m_objectwrp.x & "," & m_objectwrp.y & "], "
+      strDialogCall = strDialogCall & "position:[" & m_objectwrp.x & "," & m_objectwrp.y & "], "
     End If
 
-    StrOpenBik = StrOpenBik & "closeOnEscape:" & m_closeonescape.ToString.ToLower & ", "
+    strDialogCall = strDialogCall & "closeOnEscape:" & m_closeonescape.ToString.ToLower & ", "
 
     ' Min and max sizes only apply to a resizable dialog, and only when both dimensions are
     ' positive. A value of 0 means no limit.
     If m_sizeable And m_popopMinSize.Width > 0 And m_popopMinSize.Height > 0 Then
-      StrOpenBik = StrOpenBik & "minWidth:" & m_popopMinSize.Width & ", "
-      StrOpenBik = StrOpenBik & "minHeight:" & m_popopMinSize.Height & ", "
+      strDialogCall = strDialogCall & "minWidth:" & m_popopMinSize.Width & ", "
+      strDialogCall = strDialogCall & "minHeight:" & m_popopMinSize.Height & ", "
     End If
 
     If m_sizeable And m_popopMaxSize.Width > 0 And m_popopMaxSize.Height > 0 Then
-      StrOpenBik = StrOpenBik & "maxWidth:" & m_popopMaxSize.Width & ", "
-      StrOpenBik = StrOpenBik & "maxHeight:" & m_popopMaxSize.Height & ", "
+      strDialogCall = strDialogCall & "maxWidth:" & m_popopMaxSize.Width & ", "
+      strDialogCall = strDialogCall & "maxHeight:" & m_popopMaxSize.Height & ", "
     End If
 
     ' An empty effect name means no animation. Load maps a stored "NULL" to "".
     If m_EffectOpen <> "" Then
-      StrOpenBik = StrOpenBik & "show: {effect: """ & m_EffectOpen & """, duration: " & m_EffectOpenDuration & "}, "
+      strDialogCall = strDialogCall & "show: {effect: """ & m_EffectOpen & """, duration: " & m_EffectOpenDuration & "}, "
     End If
 
     If m_EffectClose <> "" Then
-      StrOpenBik = StrOpenBik & "hide: {effect: """ & m_EffectClose & """, duration: " & m_EffectCloseDuration & "}, "
+      strDialogCall = strDialogCall & "hide: {effect: """ & m_EffectClose & """, duration: " & m_EffectCloseDuration & "}, "
     End If
 
-    StrOpenBik = StrOpenBik & "closeText:'', "
+    strDialogCall = strDialogCall & "closeText:'', "
     ' The title is placed inside single quotes, so it goes through Quotify.
-    StrOpenBik = StrOpenBik & "title:'" & VBHelpers.Quotify(m_popuptitle) & "'"
+    strDialogCall = strDialogCall & "title:'" & VBHelpers.Quotify(m_popuptitle) & "'"
 
     If m_closeclickoutside Then
-      StrOpenBik = StrOpenBik & ", open: function() { " & _
+      strDialogCall = strDialogCall & ", open: function() { " & _
                                 "$("".ui-widget-overlay"").bind('click',function(){ " & _
                                 "Close" & ObjectName & "(); }); }"
     End If
 
-    StrOpenBik = StrOpenBik & "});"
-    fiojs.WriteString(StrOpenBik)
+    strDialogCall = strDialogCall & "});"
+    fiojs.WriteString(strDialogCall)
 
     If m_caption = False Then
       fiojs.WriteString("$(""#ui-dialog-title-" & ObjectName & """).parent().hide();")
